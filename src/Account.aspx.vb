@@ -114,7 +114,7 @@ Public Class Account
         Catch
         End Try
     End Sub
-    Private Sub txtFilterCompany_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFilterAccount.TextChanged
+    Private Sub txtFilterCompany_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFilterCompany.TextChanged
         RefreshList("Customer", ddnCustomers, txtFilterCompany.Text)
     End Sub
     Private Sub txtFilterAccount_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtFilterAccount.TextChanged
