@@ -8,6 +8,8 @@ Imports System.Net.Http
 Public Class Browser
     Private ReadOnly client As HttpClient
     Public Html As String
+    ' The rest of a tag up to its ">", which may stand inside a quoted attribute value.
+    Private Const TagRest As String = "(?:[^>""']|""[^""]*""|'[^']*')*>"
     Public Url As Uri
 
     Public Sub New(ByVal baseUrl As String)
@@ -42,6 +44,19 @@ Public Class Browser
         Return Post(nameValues.Concat({sName & ".x", "1", sName & ".y", "1"}).ToArray())
     End Function
 
+    ''' <summary>The value of the current page's input of that name, or Nothing.</summary>
+    Public Function Value(ByVal sName As String) As String
+        Dim m As Match = Regex.Match(Html, "<input\b[^>]*\sname=""" & Regex.Escape(sName) & """" & TagRest, RegexOptions.IgnoreCase)
+        If Not m.Success Then Return Nothing
+        Return If(Attr(m.Value, "value"), "")
+    End Function
+
+    ''' <summary>The texts of the options of the current page's list of that name.</summary>
+    Public Function Options(ByVal sName As String) As List(Of String)
+        Dim m As Match = Regex.Match(Html, "<select\b[^>]*\sname=""" & Regex.Escape(sName) & """[^>]*>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
+        Return Regex.Matches(m.Groups(1).Value, "<option\b[^>]*>([^<]*)</option>").Cast(Of Match)().Select(Function(o) WebUtility.HtmlDecode(o.Groups(1).Value)).ToList()
+    End Function
+
     Private Function Take(ByVal resp As HttpResponseMessage) As String
         Url = resp.RequestMessage.RequestUri
         Html = resp.Content.ReadAsStringAsync().Result
@@ -59,7 +74,7 @@ Public Class Browser
 
     Private Shared Function FormFields(ByVal sHtml As String) As Dictionary(Of String, String)
         Dim fields As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(sHtml, "<input\b[^>]*>", RegexOptions.IgnoreCase)
+        For Each m As Match In Regex.Matches(sHtml, "<input\b" & TagRest, RegexOptions.IgnoreCase)
             Dim sName As String = Attr(m.Value, "name")
             Dim sType As String = LCase(If(Attr(m.Value, "type"), "text"))
             If sName Is Nothing Then Continue For
@@ -74,7 +89,7 @@ Public Class Browser
             fields(Attr(m.Groups(1).Value, "name")) = WebUtility.HtmlDecode(m.Groups(2).Value)
         Next
         For Each m As Match In Regex.Matches(sHtml, "<select\b([^>]*)>(.*?)</select>", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
-            Dim options As MatchCollection = Regex.Matches(m.Groups(2).Value, "<option\b[^>]*>", RegexOptions.IgnoreCase)
+            Dim options As MatchCollection = Regex.Matches(m.Groups(2).Value, "<option\b" & TagRest, RegexOptions.IgnoreCase)
             Dim sValue As String = Nothing
             For Each o As Match In options
                 If sValue Is Nothing OrElse Regex.IsMatch(o.Value, "\sselected\b", RegexOptions.IgnoreCase) Then sValue = Attr(o.Value, "value")
