@@ -89,7 +89,7 @@ Public Class OpenDoc
             ' Only the first Project row of each folder is used.
             xeProject.SetAttribute("Name", dsProject.Project(0)("name"))
             xeProject.SetAttribute("CreatedBy", dsProject.Project(0)("createdby"))
-            xeProject.SetAttribute("Date", dsProject.Project(0)("createdby"))
+            xeProject.SetAttribute("Date", dsProject.Project(0)("date"))
             xeProject.SetAttribute("Scenario", dsProject.Project(0)("scenario"))
             xdRet.DocumentElement.AppendChild(xeProject)
 
