@@ -28,7 +28,15 @@ Public Class Browser
     ''' Nothing leaves the field out (an unticked box).
     ''' </summary>
     Public Function Post(ByVal ParamArray nameValues() As String) As String
-        Dim fields As Dictionary(Of String, String) = FormFields(Html)
+        Return PostTo(Url.ToString(), FormFields(Html), nameValues)
+    End Function
+
+    ''' <summary>Posts only the pairs name, value to that address, as a form would.</summary>
+    Public Function PostForm(ByVal sUrl As String, ByVal ParamArray nameValues() As String) As String
+        Return PostTo(sUrl, New Dictionary(Of String, String), nameValues)
+    End Function
+
+    Private Function PostTo(ByVal sUrl As String, ByVal fields As Dictionary(Of String, String), ByVal nameValues() As String) As String
         For i As Integer = 0 To nameValues.Length - 1 Step 2
             If nameValues(i + 1) Is Nothing Then
                 fields.Remove(nameValues(i))
@@ -36,7 +44,7 @@ Public Class Browser
                 fields(nameValues(i)) = nameValues(i + 1)
             End If
         Next
-        Return Take(client.PostAsync(Url, New FormUrlEncodedContent(fields)).Result)
+        Return Take(client.PostAsync(sUrl, New FormUrlEncodedContent(fields)).Result)
     End Function
 
     ''' <summary>Posts the form as a click on the image button of that name.</summary>
