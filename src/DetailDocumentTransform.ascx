@@ -1,5 +1,5 @@
 <%@ Control AutoEventWireup="false" Inherits="DocLibrary.DetailDocumentTransform" %>
-<div id="div_chk_<%= nDivID %>" style="border:1px solid #6699FF;margin:6px 0;padding:4px">
+<div id="div_chk_<%= nDivID %>" style="border:1px solid <%= Application["BGColor2"] %>;margin:6px 0;padding:4px">
   <b><%= PageTitle %></b>
   <img id="imgAdd" runat="server" src="images/add.gif" alt="Add a comment" title="Add a comment" style="border:1px solid gray;cursor:pointer">
   <asp:HyperLink id="hypClose" runat="server" NavigateUrl="javascript:void(0)" Text="[close]" ToolTip="Hide this view" />
