@@ -135,7 +135,7 @@ Public Class Comment
             xnm = GetNameSpaceManager(xdd)
 
             ' collect the text of the selected annotation
-            xnl = xdd.DocumentElement.SelectNodes("//aml:annotation[@aml:id='" & nID & "']//w:t", xnm)
+            xnl = xdd.DocumentElement.SelectNodes("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]//w:t", xnm)
 
             If Not xnl Is Nothing Then
 
@@ -166,7 +166,7 @@ Public Class Comment
 
 
         Try
-            xnNode = xdd.DocumentElement.SelectSingleNode("//aml:annotation[@aml:id='" & nID & "']/aml:content", xnm)
+            xnNode = xdd.DocumentElement.SelectSingleNode("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]/aml:content", xnm)
             xnImportNode = xnNode.ParentNode
 
             xddNew = New XmlDocument
@@ -181,7 +181,7 @@ Public Class Comment
 
             xnImportNode.SelectSingleNode("@aml:createdate", xnm).Value = Now.ToString("s")
 
-            xnImportNode.SelectSingleNode("//aml:annotation[@aml:id='" & nID & "']//w:t", xnm).InnerText = txtAdd.Text
+            xnImportNode.SelectSingleNode("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]//w:t", xnm).InnerText = txtAdd.Text
 
             saveWordMLDoc(xdd)
 
@@ -206,11 +206,11 @@ Public Class Comment
         Dim xnl As XmlNodeList
         Dim xn As XmlNode
 
-        xnl = xdd.DocumentElement.SelectNodes("//aml:annotation[@aml:id='" & nID & "']", xnm)
+        xnl = xdd.DocumentElement.SelectNodes("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]", xnm)
 
         If Not xnl Is Nothing Then
             For Each xn In xnl
-                xn.RemoveAll()
+                xn.ParentNode.RemoveChild(xn)
             Next
         End If
 
@@ -288,6 +288,12 @@ Public Class Comment
             Throw New UnauthorizedAccessException("Document path is outside the application folder.")
         End If
         Return sFull
+    End Function
+    ' The ID from the query string as an XPath string literal: it is compared, never read as XPath.
+    Private Function XPathLiteral(ByVal sValue As String) As String
+        If InStr(sValue, "'") = 0 Then Return "'" & sValue & "'"
+        If InStr(sValue, """") = 0 Then Return """" & sValue & """"
+        Return "concat('" & Replace(sValue, "'", "',""'"",'") & "')"
     End Function
     Private Function GetNameSpaceManager(ByVal xdd As XmlDocument) As XmlNamespaceManager
 

@@ -71,6 +71,11 @@ Public Class DetailTests
         Assert.Contains("<td>Check the final price</td>", sHtml)
         Assert.DoesNotContain("<td>Check the price</td>", sHtml)
 
+        Assert.DoesNotContain("Unexpected error", b.GetPage(sComment & "&Action=edit&ID=it's&Type=doc"))
+        b.GetPage(sComment & "&Action=delete&ID=it's&Type=doc")
+        Assert.Contains("window.close()", b.Post("cmdDelete", "Yes"))
+        Assert.Contains("<td>Check the final price</td>", b.GetPage(WordDetail))
+
         Assert.Contains("Delete this comment?", b.GetPage(sComment & "&Action=delete&ID=2&Type=doc"))
         b.Post("cmdDelete", "Yes")
         Assert.DoesNotContain("Check the final price", b.GetPage(WordDetail))
