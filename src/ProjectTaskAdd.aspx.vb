@@ -92,7 +92,7 @@ Public Class ProjectTaskAdd
     End Sub
 
     Private Sub imgClose_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgClose.Click
-        Me.Page.RegisterStartupScript("enter", "<script>window.opener.location.href='Summary.aspx?Folder=" & qsFolder & "';</script>")
+        Me.Page.RegisterStartupScript("enter", "<script>window.opener.location.href='Summary.aspx?Folder=" & Server.UrlEncode(qsFolder) & "';</script>")
         Me.Page.RegisterStartupScript("close", "<script>window.close();</script>")
 
     End Sub

@@ -73,11 +73,11 @@ Public MustInherit Class SummaryProjectCross
 
             'link / url
             lc = New LiteralControl
-            lc.Text = "</td><td><a href='" & sDocPathRelative & drv("file") & "' target='_blank' title='Open document in Microsoft Office'>" & drv("name") & "</a>"
+            lc.Text = "</td><td><a href='" & Server.HtmlEncode(sDocPathRelative & drv("file")) & "' target='_blank' title='Open document in Microsoft Office'>" & Server.HtmlEncode(drv("name")) & "</a>"
             plhMain.Controls.Add(lc)
 
             lc = New LiteralControl
-            lc.Text = "</td></td></tr>"
+            lc.Text = "</td></tr>"
             plhMain.Controls.Add(lc)
         Next
 

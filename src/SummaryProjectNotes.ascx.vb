@@ -31,7 +31,7 @@ Public MustInherit Class SummaryProjectNotes
 
     Private Sub imgAdd_Click(ByVal sender As Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgAdd.Click
 
-        Page.RegisterStartupScript("window", "<script>window.open('ProjectNoteAdd.aspx?Folder=" & sFolder & "','win','height=200,width=525,status=no,toolbar=no,menubar=no,location=no;')</script>")
+        Page.RegisterStartupScript("window", "<script>window.open('ProjectNoteAdd.aspx?Folder=" & Server.UrlEncode(sFolder) & "','win','height=200,width=525,status=no,toolbar=no,menubar=no,location=no;')</script>")
 
     End Sub
 

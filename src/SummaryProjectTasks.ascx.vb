@@ -46,13 +46,13 @@ Public MustInherit Class SummaryProjectTasks
         Dim c As Control = chk.NamingContainer
         Dim dgi As DataGridItem = CType(c, DataGridItem)
         Dim nID As Integer = CInt(dgi.Cells(0).Text)
-        Response.Redirect("Summary.aspx?Folder=" & sFolder & "&ID=" & nID & "&Status=" & chk.Checked)
+        Response.Redirect("Summary.aspx?Folder=" & Server.UrlEncode(sFolder) & "&ID=" & nID & "&Status=" & chk.Checked)
 
     End Sub
 
     Private Sub imgAdd_Click(ByVal sender As System.Object, ByVal e As System.Web.UI.ImageClickEventArgs) Handles imgAdd.Click
 
-        Page.RegisterStartupScript("window", "<script>window.open('ProjectTaskAdd.aspx?Folder=" & sFolder & "','win','height=200,width=525,status=no,toolbar=no,menubar=no,location=no;')</script>")
+        Page.RegisterStartupScript("window", "<script>window.open('ProjectTaskAdd.aspx?Folder=" & Server.UrlEncode(sFolder) & "','win','height=200,width=525,status=no,toolbar=no,menubar=no,location=no;')</script>")
 
     End Sub
 End Class

@@ -48,14 +48,17 @@ Public Class ProjectTests
     <Fact>
     Public Sub ProjectPanesShowDocumentsWithSummariesNotesAndTasks()
         Dim b As New Browser(site.BaseUrl)
-        Wizard.CreateProject(b, "Birch Street Bakery", "Panes", "2027-03-15")
-        Dim sHtml As String = b.GetPage("Summary.aspx?Folder=Panes")
+        Wizard.CreateProject(b, "Birch Street Bakery", "Baker's Panes", "2027-03-15")
+        Dim sHtml As String = b.GetPage("Summary.aspx?Folder=Baker's Panes")
         Assert.Contains("<b>Proposal Library</b> (Word document)", sHtml)
         Assert.Contains("<b>Proposal Library</b> (Excel workbook)", sHtml)
         Assert.Contains("Subject: Birch Street Bakery", sHtml)
-        Assert.Contains("<a href=""Proposal/Panes/PriceSheet.xml.xls"" target=""_blank"">Price Sheet</a>", sHtml)
+        Assert.Contains("<a href='Proposal/Baker&#39;s Panes/PriceSheet.xml.xls' target='_blank'", sHtml)
+        Assert.Contains("<a href=""Proposal/Baker's Panes/PriceSheet.xml.xls"" target=""_blank"">Price Sheet</a>", sHtml)
         Assert.Contains("Welcome... add notes", sHtml)
-        Assert.Contains("Create Proposal for Panes", sHtml)
+        Assert.Contains("Create Proposal for Baker's Panes", sHtml)
+        Dim sAddNote As String = Regex.Match(sHtml, "name=""([^""]+imgAdd)""[^>]*alt=""Add a note""").Groups(1).Value
+        Assert.Contains("window.open('ProjectNoteAdd.aspx?Folder=Baker%27s+Panes'", b.ClickImage(sAddNote))
     End Sub
 
     <Fact>
@@ -75,6 +78,8 @@ Public Class ProjectTests
         Wizard.CreateProject(b, "Birch Street Bakery", "Noted", "2027-03-15")
         b.GetPage("ProjectNoteAdd.aspx?Folder=Noted")
         Assert.Contains("window.close()", b.ClickImage("imgEnter", "txtAdd", "Call the bakery"))
+        b.GetPage("ProjectNoteAdd.aspx?Folder=Noted's")
+        Assert.Contains("href='Summary.aspx?Folder=Noted%27s'", b.ClickImage("imgClose"))
         Dim sHtml As String = b.GetPage("Summary.aspx?Folder=Noted")
         Dim sRemove As String = Regex.Match(sHtml, "href=""([^""]*)"" title=""Remove the note"">x</a></td><td>Call the bakery").Groups(1).Value
         Assert.Equal("Summary.aspx?Folder=Noted&amp;Remove=Note&amp;ID=2", sRemove)
@@ -89,6 +94,8 @@ Public Class ProjectTests
         Wizard.CreateProject(b, "Birch Street Bakery", "Tasked", "2027-03-15")
         b.GetPage("ProjectTaskAdd.aspx?Folder=Tasked")
         b.ClickImage("imgEnter", "txtAdd", "Send the price sheet")
+        b.GetPage("ProjectTaskAdd.aspx?Folder=Tasked's")
+        Assert.Contains("href='Summary.aspx?Folder=Tasked%27s'", b.ClickImage("imgClose"))
         Dim task As Func(Of XElement) = Function() XDocument.Load(Path.Combine(ProjectDir("Tasked"), "Project.xml")).Root.Elements(pf + "Task").Single(Function(t) t.Element(pf + "Text").Value = "Send the price sheet")
         Assert.Equal("false", task().Element(pf + "Completed").Value)
 
