@@ -56,8 +56,8 @@ Public Class Summary
         Dim myFolder As String = Request.QueryString("Folder")
 
         If myFolder <> "" And Request.QueryString("Delete") = "Remove" Then
-            If Request.QueryString("Prompt") = "False" Then
-                'User clicked the Yes in the Summary of Projects page. Don't show Prompt screen here
+            If Request.QueryString("Prompt") = "False" And Not File.Exists(System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & myFolder & "/Project.xml") Then
+                'User clicked the delete link of a folder in error (no Project.xml) in the projects menu. Don't show Prompt screen here
                 cmdDelete_Click(sender, e)
             Else
                 'User clicked the DELETE link from the Two PROJECT page.
@@ -135,7 +135,7 @@ Public Class Summary
             dsProject.AcceptChanges()
             WriteDataSet(z)
         Finally
-            Response.Redirect("Summary.aspx?Folder=" & sFolder)
+            Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
     End Sub
 
@@ -149,7 +149,7 @@ Public Class Summary
             dsProject.AcceptChanges()
             WriteDataSet(z)
         Finally
-            Response.Redirect("Summary.aspx?Folder=" & sFolder)
+            Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
     End Sub
 
@@ -163,7 +163,7 @@ Public Class Summary
             dsProject.AcceptChanges()
             WriteDataSet(z)
         Finally
-            Response.Redirect("Summary.aspx?Folder=" & sFolder)
+            Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
     End Sub
 

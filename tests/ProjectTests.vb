@@ -117,6 +117,8 @@ Public Class ProjectTests
     Public Sub DeletePromptKeepsOnNoAndDeletesOnYes()
         Dim b As New Browser(site.BaseUrl)
         Wizard.CreateProject(b, "Birch Street Bakery", "Doomed", "2027-03-15")
+        Assert.Contains("Delete the project <b>Doomed</b>", b.GetPage("Summary.aspx?Folder=Doomed&Delete=Remove&Prompt=False"))
+        Assert.True(Directory.Exists(ProjectDir("Doomed")))
         Assert.Contains("Delete the project <b>Doomed</b>", b.GetPage("Summary.aspx?Folder=Doomed&Delete=Remove"))
         b.Post("cmdCancel", "No")
         Assert.Equal("Folder=Doomed", b.Url.Query.TrimStart("?"c))
