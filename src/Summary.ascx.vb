@@ -30,7 +30,7 @@ Public MustInherit Class Summary1
         With hlk
             .Text = sFolder
             If sFolder <> "n/a" Then
-                .NavigateUrl = "Summary.aspx?Folder=" & sFolder
+                .NavigateUrl = "Summary.aspx?Folder=" & Server.UrlEncode(sFolder)
             Else
                 .NavigateUrl = "Summary.aspx"
             End If

@@ -41,7 +41,7 @@ Public Class ProjectTests
         Dim sHtml As String = b.GetPage("Summary.aspx")
         Assert.Contains("<td>Proposals</td><td>" & nProjects & "</td>", sHtml)
         Assert.Contains("<td>Documents</td><td>" & 2 * nProjects & "</td>", sHtml)
-        Assert.Contains("href=""Summary.aspx?Folder=Latest One"">Latest One</a>", sHtml)
+        Assert.Contains("href=""Summary.aspx?Folder=Latest+One"">Latest One</a>", sHtml)
         Assert.Contains("<td>Created by</td><td>Dana Reyes</td>", sHtml)
     End Sub
 
