@@ -280,7 +280,7 @@ Public Class Comment
 
     End Sub
 
-    Private Function GetPathInApplication(ByVal sCandidate As String) As String
+    Friend Shared Function GetPathInApplication(ByVal sCandidate As String) As String
         Dim sRoot As String = Path.GetFullPath(System.AppDomain.CurrentDomain.BaseDirectory)
         If Not sRoot.EndsWith(Path.DirectorySeparatorChar.ToString()) Then sRoot = sRoot & Path.DirectorySeparatorChar
         Dim sFull As String = Path.GetFullPath(sCandidate)

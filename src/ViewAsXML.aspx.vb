@@ -35,9 +35,9 @@ Public Class ViewAsXML
                 .PreserveWhitespace = True
                 .XmlResolver = Nothing
                 If InStr(sXMLFile, ":\") > 0 Then
-                    .Load(sXMLFile)
+                    .Load(Comment.GetPathInApplication(sXMLFile))
                 Else
-                    .Load(Server.MapPath(sXMLFile))
+                    .Load(Comment.GetPathInApplication(Server.MapPath(sXMLFile)))
                 End If
             End With
 
@@ -52,9 +52,9 @@ Public Class ViewAsXML
 
                 ' Load XSLT logic  
                 If InStr(sXSLFile, ":\") > 0 Then
-                    xslDoc.Load(sXSLFile)
+                    xslDoc.Load(Comment.GetPathInApplication(sXSLFile))
                 Else
-                    xslDoc.Load(Server.MapPath(sXSLFile))
+                    xslDoc.Load(Comment.GetPathInApplication(Server.MapPath(sXSLFile)))
                 End If
 
                 Dim output As New System.IO.StringWriter
@@ -64,7 +64,7 @@ Public Class ViewAsXML
 
         Catch ex As Exception
             Response.Write("<b>Error attempting to display XML:</b><p></p>")
-            Response.Write(ex.ToString())
+            Response.Write("The file could not be read or transformed.")
         End Try
 
 

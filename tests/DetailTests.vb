@@ -86,6 +86,9 @@ Public Class DetailTests
         Dim b As Browser = NewBrowserWithProject()
         Assert.Contains("<Worksheet ss:Name=""Prices"">", b.GetPage("ViewAsXML.aspx?XMLFile=Proposal/Detailed/PriceSheet.xml.xls"))
         Assert.Contains("<li>Prices</li>", b.GetPage("ViewAsXML.aspx?XMLFile=Proposal/Detailed/PriceSheet.xml.xls&XSLFile=XSLTforOffice/xlSheets.xslt"))
+        Dim sHtml As String = b.GetPage("ViewAsXML.aspx?XMLFile=Proposal/Detailed/Missing.xml")
+        Assert.Contains("Error attempting to display XML", sHtml)
+        Assert.DoesNotContain(site.SiteDir, sHtml)
     End Sub
 
     <Fact>
