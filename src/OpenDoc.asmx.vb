@@ -101,15 +101,15 @@ Public Class OpenDoc
                 xeProject.AppendChild(xeDocument)
 
                 xeInner = xdRet.CreateElement("Name")
-                xeInner.InnerXml = rowDocument("name")
+                xeInner.InnerText = rowDocument("name")
                 xeDocument.AppendChild(xeInner)
 
                 xeInner = xdRet.CreateElement("File")
-                xeInner.InnerXml = rowDocument("file")
+                xeInner.InnerText = rowDocument("file")
                 xeDocument.AppendChild(xeInner)
 
                 xeInner = xdRet.CreateElement("Type")
-                xeInner.InnerXml = rowDocument("type")
+                xeInner.InnerText = rowDocument("type")
                 xeDocument.AppendChild(xeInner)
 
             Next
@@ -127,8 +127,10 @@ Public Class OpenDoc
 
         Dim path As String
 
-        ' Folder and Name are joined first, and the whole combined path is checked.
-        path = ResolveInBase(System.AppDomain.CurrentDomain.BaseDirectory + Scenario + "/" + Folder + "/" + Name)
+        ' Folder and Name are joined first, and the whole combined path is checked against the
+        ' scenario folder, which itself must lie below the application folder.
+        path = ResolveInBase(System.AppDomain.CurrentDomain.BaseDirectory + Scenario + "/" + Folder + "/" + Name, _
+                             ResolveInBase(System.AppDomain.CurrentDomain.BaseDirectory + Scenario + "/"))
 
         Dim xdRet As XmlDocument
         xdRet = New XmlDocument
@@ -147,20 +149,20 @@ Public Class OpenDoc
     End Function
 
     ''' <summary>
-    ''' Expands target to a full path and throws unless it lies under the application folder,
-    ''' comparing without regard to case. The separator appended to baseDir keeps a sibling such as
-    ''' C:\app2 from matching C:\app.
+    ''' Expands target to a full path and throws unless it lies below inFolder (by default the
+    ''' application folder), comparing without regard to case. The separator appended to baseDir
+    ''' keeps a sibling such as C:\app2 from matching C:\app.
     ''' </summary>
-    Private Function ResolveInBase(ByVal target As String) As String
+    Private Function ResolveInBase(ByVal target As String, Optional ByVal inFolder As String = Nothing) As String
 
-        Dim baseDir As String = System.IO.Path.GetFullPath(System.AppDomain.CurrentDomain.BaseDirectory)
+        Dim baseDir As String = System.IO.Path.GetFullPath(If(inFolder, System.AppDomain.CurrentDomain.BaseDirectory))
         If Not baseDir.EndsWith(System.IO.Path.DirectorySeparatorChar.ToString()) Then
             baseDir = baseDir & System.IO.Path.DirectorySeparatorChar
         End If
 
         Dim fullPath As String = System.IO.Path.GetFullPath(target)
-        If Not fullPath.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) Then
-            Throw New UnauthorizedAccessException("The requested path is outside the application folder.")
+        If Not fullPath.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) OrElse fullPath.Length = baseDir.Length Then
+            Throw New UnauthorizedAccessException("The requested path is outside its folder.")
         End If
 
         Return fullPath

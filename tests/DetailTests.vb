@@ -94,13 +94,17 @@ Public Class DetailTests
     <Fact>
     Public Sub OpenDocListsProjectsAndReturnsDocuments()
         Dim b As Browser = NewBrowserWithProject()
+        Dim sProject As String = Path.Combine(site.SiteDir, "Proposal", "Detailed", "Project.xml")
+        File.WriteAllText(sProject, File.ReadAllText(sProject).Replace(">Price Sheet<", ">Price &amp; Terms<"), Text.Encoding.Unicode)
         Dim listing As XElement = XElement.Parse(b.PostForm("OpenDoc.asmx/Listing", "Scenario", "Proposal"))
         Dim project As XElement = listing.Descendants().Single(Function(e) e.Name.LocalName = "Project" AndAlso CStr(e.Attribute("Name")) = "Detailed")
         Dim dCreated As Date = Directory.GetCreationTime(Path.Combine(site.SiteDir, "Proposal", "Detailed"))
         Assert.InRange(CDate(project.Attribute("Date").Value), dCreated.AddMinutes(-1), dCreated.AddMinutes(1))
         Assert.Contains("PriceSheet.xml.xls", project.Value)
+        Assert.Contains("Price & Terms", project.Value)
 
         Assert.Contains("<ns0:StartDate", b.PostForm("OpenDoc.asmx/Document", "Folder", "Detailed", "Name", "ProposalLetter.xml.doc", "Scenario", "Proposal"))
         Assert.Throws(Of Net.Http.HttpRequestException)(Function() b.PostForm("OpenDoc.asmx/Document", "Folder", "..", "Name", "../../etc/hostname", "Scenario", "Proposal"))
+        Assert.Throws(Of Net.Http.HttpRequestException)(Function() b.PostForm("OpenDoc.asmx/Document", "Folder", "..", "Name", "Web.config", "Scenario", "Proposal"))
     End Sub
 End Class
