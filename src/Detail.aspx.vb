@@ -82,7 +82,8 @@ Public Class Detail
                 sApp = "Microsoft Excel"
         End Select
         With hypLink
-            .NavigateUrl = sLink
+            'The link stays a path relative to this page, never a scheme such as javascript:
+            .NavigateUrl = "./" & sLink
             .ImageUrl = "images/" + sType + ".gif"
             .ToolTip = "Open Document in " + sApp
         End With
@@ -94,7 +95,7 @@ Public Class Detail
         For Each drwT In dtsXSL.Tables("XSL").Select("type='" + Replace(sType, "'", "''") + "'")
             ctlLit = New LiteralControl
             ctlLit.Text = "<td width='" & Int(90 / nCols) & "%'>"
-            If nCount / nCols = 1 Then
+            If nCount Mod nCols = 0 Then
                 ctlLit.Text = "<tr>" & ctlLit.text
             End If
             plhTable.Controls.Add(ctlLit)
@@ -110,7 +111,7 @@ Public Class Detail
 
             ctlLitEnd = New LiteralControl
             ctlLitEnd.Text = "</td>"
-            If nCount / (nCols - 1) = 1 Then
+            If nCount Mod nCols = nCols - 1 Then
                 ctlLitEnd.Text = ctlLitEnd.text & "</tr>"
             End If
 
