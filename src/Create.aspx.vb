@@ -65,9 +65,9 @@ Public Class Create
     Private Sub cmdEnter_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEnter.Click
         SubmitUI()
 
-        ' Clone copies only the table layout, not the rows. Removing Customers from the copy
-        ' therefore leaves the session DataSet untouched.
-        Dim dst As DataSet = Session("dstInput").Clone
+        ' Copy takes the tables with their rows. Removing Customers from the copy leaves the
+        ' session DataSet untouched.
+        Dim dst As DataSet = Session("dstInput").Copy
         Dim dt As DataTable = dst.Tables("Customers")
 
         If Not Nothing Is dt Then
@@ -368,7 +368,7 @@ Public Class Create
         End If
 
         Dim xnDocProp As Object
-        xnDocProp = xnCustomDocProps.SelectSingleNode("/o:" & sProperty, nsm)
+        xnDocProp = xnCustomDocProps.SelectSingleNode("o:" & sProperty, nsm)
 
         If xnDocProp Is Nothing Then
             Dim xeNewNode As XmlElement = xdd.CreateElement("o", sProperty, nsm.LookupNamespace(nsm.NameTable.Get("o")))
@@ -478,20 +478,24 @@ Public Class Create
                     xnValue = xnRow.SelectSingleNode("ss:Cell[" & sCol & "]", nsm)
                 Else
                     'look for an index closest to, but less than (lower-left corner) the cell to be mapped...
+                    'before the first indexed cell, the row's first cell is column 1
                     Dim xnCell As XmlNode = xnRow.SelectSingleNode("ss:Cell[@ss:Index<=" & sCol & "][last()]", nsm)
+                    Dim lIndex As Long = 1
 
-                    Dim lIndex As Long = CLng(xnCell.SelectSingleNode("@ss:Index", nsm).Value)
+                    If xnCell Is Nothing Then
+                        xnCell = xnRow.SelectSingleNode("ss:Cell[1][not(@ss:Index)]", nsm)
+                    Else
+                        lIndex = CLng(xnCell.SelectSingleNode("@ss:Index", nsm).Value)
+                    End If
                     xnValue = xnCell
                     If lIndex <> CLng(sCol) Then
                         Dim i As Long
                         For i = 1 To CLng(sCol) - lIndex
-                            Dim xnTest As XmlNode = xnValue.NextSibling
-                            If Not xnTest Is Nothing Then
-                                Do While xnTest.Name = "#whitespace"
-                                    xnTest = xnTest.NextSibling
-                                    xnValue = xnTest
-                                Loop
-                            End If
+                            'step to the next cell, past any whitespace; Nothing past the last cell
+                            Do While Not xnValue Is Nothing
+                                xnValue = xnValue.NextSibling
+                                If xnValue Is Nothing OrElse xnValue.Name <> "#whitespace" Then Exit Do
+                            Loop
                         Next
                     End If
                 End If
@@ -546,7 +550,7 @@ Public Class Create
         End If
 
         Dim xnDocProp As Object
-        xnDocProp = xnCustomDocProps.SelectSingleNode("/o:" & sProperty, nsm)
+        xnDocProp = xnCustomDocProps.SelectSingleNode("o:" & sProperty, nsm)
 
         If xnDocProp Is Nothing Then
             Dim xeNewNode As XmlElement = xdd.CreateElement(sProperty, nsm.LookupNamespace(nsm.NameTable.Get("o")))

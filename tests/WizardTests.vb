@@ -53,6 +53,7 @@ Public Class WizardTests
         Dim sHtml As String = Wizard.CreateProject(b, "Birch Street Bakery", "Bakery Bid", "2027-03-15")
         Assert.True(Regex.IsMatch(sHtml, "(?s)Complete!.*<table.*Proposal Letter.*Price Sheet"), sHtml)
 
+        Assert.Contains("<Customer>Birch Street Bakery</Customer>", File.ReadAllText(Path.Combine(site.SiteDir, "UserOutput.xml")))
         Dim sDir As String = Path.Combine(site.SiteDir, "Proposal", "Bakery Bid")
         Dim word As XDocument = XDocument.Load(Path.Combine(sDir, "ProposalLetter.xml.doc"))
         Dim excel As XDocument = XDocument.Load(Path.Combine(sDir, "PriceSheet.xml.xls"))
@@ -77,6 +78,30 @@ Public Class WizardTests
         Assert.StartsWith("Welcome", project.Element(pf + "Note").Element(pf + "Text").Value)
         Assert.Equal("Create Proposal for Bakery Bid", project.Element(pf + "Task").Element(pf + "Text").Value)
         Assert.Equal("true", project.Element(pf + "Task").Element(pf + "Completed").Value)
+    End Sub
+
+    <Fact>
+    Public Sub TemplatePropertiesAndIndexedCellsAreFilledInPlace()
+        Dim sWord As String = Path.Combine(site.SiteDir, "OfficeML", "ProposalLetter.xml")
+        Dim sExcel As String = Path.Combine(site.SiteDir, "OfficeML", "PriceSheet.xml")
+        Dim sWordOriginal As String = File.ReadAllText(sWord)
+        Dim sExcelOriginal As String = File.ReadAllText(sExcel)
+        Const sCustom As String = "</o:DocumentProperties><o:CustomDocumentProperties><o:City dt:dt=""string"">Old</o:City></o:CustomDocumentProperties>"
+        Try
+            File.WriteAllText(sWord, sWordOriginal.Replace("</o:DocumentProperties>", sCustom))
+            File.WriteAllText(sExcel, sExcelOriginal.Replace("</o:DocumentProperties>", sCustom).Replace("<Cell><Data ss:Type=""String""></Data></Cell>", "<Cell/><Cell ss:Index=""4""><Data ss:Type=""String"">Note</Data></Cell>"))
+            Wizard.CreateProject(New Browser(site.BaseUrl), "Birch Street Bakery", "Indexed", "2027-03-15")
+        Finally
+            File.WriteAllText(sWord, sWordOriginal)
+            File.WriteAllText(sExcel, sExcelOriginal)
+        End Try
+        Dim sDir As String = Path.Combine(site.SiteDir, "Proposal", "Indexed")
+        Dim excel As XDocument = XDocument.Load(Path.Combine(sDir, "PriceSheet.xml.xls"))
+        For Each doc As XDocument In {XDocument.Load(Path.Combine(sDir, "ProposalLetter.xml.doc")), excel}
+            Assert.Equal("Lakeside", doc.Descendants(o + "City").Single().Value)
+        Next
+        Dim cells As List(Of XElement) = excel.Descendants(ss + "Row").ElementAt(2).Elements(ss + "Cell").ToList()
+        Assert.Equal({"Start date", "2027-03-15", "Note"}, cells.Select(Function(c) c.Value))
     End Sub
 
     <Fact>
