@@ -34,17 +34,17 @@ Public MustInherit Class DetailDocumentTransform
             Try
                 xmlTransform.Document = xdd
                 Select Case nType
-                    Case 0
+                    Case Detail.TransformType.Regular
                         imgAdd.Visible = False
                         xmlTransform.TransformSource = sXsl
 
-                    Case 1
+                    Case Detail.TransformType.wdComments
                         imgAdd.Visible = True
                         imgAdd.Attributes.Add("onclick", "NewNote('" + JsString(sLink) + "','" + JsString(sType) + "')")
                         ParameterizedTransform()
                         PageTitle = " " + PageTitle
 
-                    Case 2
+                    Case Detail.TransformType.xlLinks
                         imgAdd.Visible = False
                         ParameterizedTransform()
                 End Select
