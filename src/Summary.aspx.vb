@@ -120,8 +120,8 @@ Public Class Summary
     Private Sub ToggleStatus(ByVal nTaskID As Integer, ByVal bStatus As Boolean, ByVal sFolder As String)
         Try
             If Not IsProjectFolder(sFolder) Then Exit Sub
-            Dim z As Object = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
-            dsProject.ReadXml(z)
+            Dim sProjectFile As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
+            dsProject.ReadXml(sProjectFile)
             Dim myTaskRow() As DataRow = dsProject.Task.Select("TaskID = " & nTaskID)
             myTaskRow(0).Item("Completed") = bStatus
             If bStatus Then
@@ -133,7 +133,7 @@ Public Class Summary
             End If
 
             dsProject.AcceptChanges()
-            WriteDataSet(z)
+            WriteDataSet(sProjectFile)
         Finally
             Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
@@ -142,12 +142,12 @@ Public Class Summary
     Private Sub RemoveTask(ByVal nTaskID As Integer, ByVal sFolder As String)
         Try
             If Not IsProjectFolder(sFolder) Then Exit Sub
-            Dim z As Object = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
-            dsProject.ReadXml(z)
+            Dim sProjectFile As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
+            dsProject.ReadXml(sProjectFile)
             Dim myTaskRow() As DataRow = dsProject.Task.Select("TaskID = " & nTaskID)
             myTaskRow(0).Delete()
             dsProject.AcceptChanges()
-            WriteDataSet(z)
+            WriteDataSet(sProjectFile)
         Finally
             Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
@@ -156,12 +156,12 @@ Public Class Summary
     Private Sub RemoveNote(ByVal nNoteID As Integer, ByVal sFolder As String)
         Try
             If Not IsProjectFolder(sFolder) Then Exit Sub
-            Dim z As Object = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
-            dsProject.ReadXml(z)
+            Dim sProjectFile As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder & "/Project.xml"
+            dsProject.ReadXml(sProjectFile)
             Dim myNoteRow() As DataRow = dsProject.Note.Select("NoteID = " & nNoteID)
             myNoteRow(0).Delete()
             dsProject.AcceptChanges()
-            WriteDataSet(z)
+            WriteDataSet(sProjectFile)
         Finally
             Response.Redirect("Summary.aspx?Folder=" & sFolder, False)
         End Try
@@ -177,9 +177,9 @@ Public Class Summary
     Private Sub ProcessOneProject(ByVal sFolder As String)
         If Not IsProjectFolder(sFolder) Then Exit Sub
         Dim nTotSize As Double
-        Dim x As Object = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder
+        Dim sProjectFolder As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & sFolder
 
-        dsProject.ReadXml(x & "/Project.xml")
+        dsProject.ReadXml(sProjectFolder & "/Project.xml")
 
         'Loop through all the Documents for the Project
         Dim workRow As DataRow
@@ -187,7 +187,7 @@ Public Class Summary
         Dim nCountDocuments As Integer
         For Each workRow In dsProject.Document.Rows
             nCountDocuments += 1
-            docFile = New FileInfo(x & "\" & workRow("file"))
+            docFile = New FileInfo(sProjectFolder & "\" & workRow("file"))
             nTotSize += docFile.Length
         Next
 
@@ -261,10 +261,10 @@ Public Class Summary
         tDir = New DirectoryInfo(System.AppDomain.CurrentDomain.BaseDirectory & sCurrScenario & "/")
         Dim sRetToFolder As String
         Dim workRow As DataRow
-        Dim workDocs() As DirectoryInfo = tDir.GetDirectories
+        Dim workDirs() As DirectoryInfo = tDir.GetDirectories
         Dim d As Integer
-        For d = 0 To workDocs.Length - 1
-            workDir = workDocs(d)
+        For d = 0 To workDirs.Length - 1
+            workDir = workDirs(d)
             nCountProjects = nCountProjects + 1
 
             'Load the Project data set
@@ -312,9 +312,9 @@ Public Class Summary
 
         'Here we know that "Yes" was selected in the DeleteProject() procedure.
         If Request.QueryString("Delete") = "Remove" Then
-            Dim x As String = Request.QueryString("Folder")
-            Dim myDir As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & x
-            If IsProjectFolder(x) Then
+            Dim myFolder As String = Request.QueryString("Folder")
+            Dim myDir As String = System.AppDomain.CurrentDomain.BaseDirectory & Session("Scenario") & "/" & myFolder
+            If IsProjectFolder(myFolder) Then
                 Dim fInfo As New DirectoryInfo(myDir)
                 If fInfo.Exists Then
                     fInfo.Delete(True)
@@ -342,7 +342,7 @@ Public Class Summary
         Next
     End Sub
 
-    Private Sub ProcessProjects_nogstalgic()
+    Private Sub ProcessProjectsWithXmlDocument()
         'Opens up each Project, and extracts the information to 
         'show in the Summary of All Projects page
         Dim mySummary As Summary1
@@ -362,10 +362,10 @@ Public Class Summary
         Dim xmlEl As XmlNode
         Dim xmlRoot As XmlElement
         Dim sRetToFolder As String
-        Dim workDocs() As DirectoryInfo = tDir.GetDirectories
+        Dim workDirs() As DirectoryInfo = tDir.GetDirectories
         Dim d As Integer
-        For d = 0 To workDocs.Length - 1
-            workDir = workDocs(d)
+        For d = 0 To workDirs.Length - 1
+            workDir = workDirs(d)
             nCountProjects = nCountProjects + 1
             'find documents in each Project
             xmlDoc = New XmlDocument
