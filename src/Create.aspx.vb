@@ -70,7 +70,7 @@ Public Class Create
         Dim dst As DataSet = Session("dstInput").Copy
         Dim dt As DataTable = dst.Tables("Customers")
 
-        If Not Nothing Is dt Then
+        If Not dt Is Nothing Then
             dst.Tables.Remove(dt)
         End If
 
@@ -105,15 +105,15 @@ Public Class Create
     End Sub
 
     Private Sub ProcessDocuments()
-        Dim sOfficeMLDir As String = System.AppDomain.CurrentDomain.BaseDirectory
+        Dim sBaseDir As String = System.AppDomain.CurrentDomain.BaseDirectory
 
-        Dim diOfficeML As New DirectoryInfo(sOfficeMLDir & Application("OfficeMLDir"))
+        Dim diOfficeML As New DirectoryInfo(sBaseDir & Application("OfficeMLDir"))
         sDocPathRelative = Session("Scenario") & "/" & txtName.Value
 
-        Dim diDoc As New DirectoryInfo(sOfficeMLDir & sDocPathRelative & "/")
+        Dim diDoc As New DirectoryInfo(sBaseDir & sDocPathRelative & "/")
         ' Runs before the recursive delete below, so a name such as ".." or an absolute path can
         ' never remove or create a folder outside the scenario folder.
-        If Not IsInsideFolder(sOfficeMLDir & Session("Scenario"), diDoc.FullName) Then
+        If Not IsInsideFolder(sBaseDir & Session("Scenario"), diDoc.FullName) Then
             Throw New ArgumentException("Invalid project name.")
         End If
         ' An existing project folder with the same name is removed with all its files, so creating
@@ -132,7 +132,7 @@ Public Class Create
         End With
         dsProject.Project.AddProjectRow(rownew)
 
-        Dim tblDocuments As New DataTable
+        Dim tblDocuments As DataTable
         tblDocuments = Session("dstInput").Tables("Documents")
 
         For Each row In tblDocuments.Rows
@@ -226,12 +226,12 @@ Public Class Create
     End Sub
 
     Function GetNameSpaceManager(ByVal xdd As XmlDocument) As XmlNamespaceManager
-        Dim nsm As Object = New XmlNamespaceManager(xdd.NameTable)
+        Dim nsm As New XmlNamespaceManager(xdd.NameTable)
         ' Registers each prefixed xmlns declaration on the root element; the default namespace has
         ' no prefix and is skipped. The XPath queries below rely on prefixes such as w, o, aml,
         ' ss, dt and x2 being declared there.
         For Each xa As XmlAttribute In xdd.DocumentElement.Attributes
-            If xa.Prefix = "xmlns" Then nsm.AddNamespace(xa.LocalName.ToString, xa.Value.ToString)
+            If xa.Prefix = "xmlns" Then nsm.AddNamespace(xa.LocalName, xa.Value)
         Next
         nsm.AddNamespace("ud2", "urn:schemas-microsoft-com.office11demos.unlockdata")
         ' A second AddNamespace for the same prefix replaces the first mapping. ud2 therefore
@@ -243,8 +243,8 @@ Public Class Create
 
     Function WordMLTransform(ByVal xdd As XmlDocument) As XmlDocument
         Dim nsm As XmlNamespaceManager = GetNameSpaceManager(xdd)
-        Dim tblCompany As New DataTable
-        Dim tblCustomer As New DataTable
+        Dim tblCompany As DataTable
+        Dim tblCustomer As DataTable
 
         tblCompany = Session("dstInput").Tables("Company")
         tblCustomer = Session("dstInput").Tables("Customer")
@@ -277,7 +277,7 @@ Public Class Create
             WordCustomDocProp(col.ColumnName, col.Table.Rows(0).Item(col.ColumnName).ToString, xdd, nsm)
         Next
 
-        Dim tblDataItems As Object = Session("dstInput").Tables("DataItems")
+        Dim tblDataItems As DataTable = Session("dstInput").Tables("DataItems")
 
         Dim rowDataItem As DataRow
         For Each rowDataItem In tblDataItems.Rows
@@ -346,8 +346,6 @@ Public Class Create
             xnDocProp.InnerText = sValue
         End If
 
-        Exit Sub
-
     End Sub
 
     Public Sub WordCustomDocProp(ByVal sProperty As String, ByVal sValue As String, ByVal xdd As XmlDocument, ByVal nsm As XmlNamespaceManager)
@@ -367,7 +365,7 @@ Public Class Create
             xnCustomDocProps = xeNewNode
         End If
 
-        Dim xnDocProp As Object
+        Dim xnDocProp As XmlNode
         xnDocProp = xnCustomDocProps.SelectSingleNode("o:" & sProperty, nsm)
 
         If xnDocProp Is Nothing Then
@@ -379,13 +377,12 @@ Public Class Create
         Else
             xnDocProp.InnerText = sValue
         End If
-        Exit Sub
     End Sub
 
     Function ExcelMLTransform(ByVal xdd As XmlDocument) As XmlDocument
         Dim nsm As XmlNamespaceManager = GetNameSpaceManager(xdd)
-        Dim tblCompany As New DataTable
-        Dim tblCustomer As New DataTable
+        Dim tblCompany As DataTable
+        Dim tblCustomer As DataTable
 
         tblCompany = Session("dstInput").Tables("Company")
         tblCustomer = Session("dstInput").Tables("Customer")
@@ -412,7 +409,7 @@ Public Class Create
             ExcelCustomDocProp(col.ColumnName, col.Table.Rows(0).Item(col.ColumnName).ToString, xdd, nsm)
         Next
 
-        Dim tblDataItems As Object = Session("dstInput").Tables("DataItems")
+        Dim tblDataItems As DataTable = Session("dstInput").Tables("DataItems")
 
         Dim rowDataItem As DataRow
         For Each rowDataItem In tblDataItems.Rows
@@ -440,7 +437,7 @@ Public Class Create
                 End If
             Next
 
-            Dim xnData As Object = xnParent.SelectSingleNode("ss:Data", nsm)
+            Dim xnData As XmlNode = xnParent.SelectSingleNode("ss:Data", nsm)
             If xnData Is Nothing Then
                 Dim sNameSpace As String = nsm.LookupNamespace(nsm.NameTable.Get("ss"))
                 ' A created cell value is typed String, so numbers are stored as text.
@@ -528,7 +525,6 @@ Public Class Create
             xnDocProp.InnerText = sValue
         End If
 
-        Exit Sub
     End Sub
 
     Public Sub ExcelCustomDocProp(ByVal sProperty As String, ByVal sValue As String, ByVal xdd As XmlDocument, ByVal nsm As XmlNamespaceManager)
@@ -549,7 +545,7 @@ Public Class Create
             xnCustomDocProps = xeNewNode
         End If
 
-        Dim xnDocProp As Object
+        Dim xnDocProp As XmlNode
         xnDocProp = xnCustomDocProps.SelectSingleNode("o:" & sProperty, nsm)
 
         If xnDocProp Is Nothing Then
@@ -561,7 +557,6 @@ Public Class Create
             xnDocProp.InnerText = sValue
         End If
 
-        Exit Sub
     End Sub
 
     Private Sub cmdAdd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdAdd.Click
