@@ -54,8 +54,7 @@ Public Class Comment
     End Sub
 
     Private Sub Add_Click()
-        Dim nCount As Integer
-        Dim sText As String = txtAdd.Text
+        Dim nNewID As Integer
         Dim xdd As XmlDocument = getWordMLDoc()
         Dim xnm As XmlNamespaceManager = GetNameSpaceManager(xdd)
         Dim xnl As XmlNodeList
@@ -65,15 +64,15 @@ Public Class Comment
 
         Try
 
-            ' need to find total count of annotations that are in file to create new id
+            ' the new annotation's id is one past the highest id in the file
 
             xnl = xdd.DocumentElement.SelectNodes("//aml:annotation/@aml:id", xnm)
 
             For Each xnNode In xnl
-                If xnNode.Value > nCount Then nCount = xnNode.Value
+                If xnNode.Value > nNewID Then nNewID = xnNode.Value
             Next
 
-            nCount = nCount + 1    ' assign a new unique number to the annotation
+            nNewID = nNewID + 1    ' assign a new unique number to the annotation
 
             ' need to find if this is the first comment in the file
 
@@ -92,11 +91,11 @@ Public Class Comment
                 xddNew.Load(Server.MapPath("WordCommentFragment.xml"))
 
                 xnCmntTemplate = xddNew.DocumentElement.SelectSingleNode("//w:r", xnm)
-                xnCmntTemplate.SelectSingleNode("//@aml:id", xnm).Value = nCount
+                xnCmntTemplate.SelectSingleNode("//@aml:id", xnm).Value = nNewID
                 xnCmntTemplate.SelectSingleNode("//@aml:author", xnm).Value = Session("UserName")
                 xnCmntTemplate.SelectSingleNode("//@aml:createdate", xnm).Value = Now.ToString("s")
                 xnCmntTemplate.SelectSingleNode("//@w:initials", xnm).Value = "AUTO"
-                xnCmntTemplate.SelectSingleNode("//aml:annotation[@aml:id='" & nCount & "']//w:t", xnm).InnerText = txtAdd.Text
+                xnCmntTemplate.SelectSingleNode("//aml:annotation[@aml:id='" & nNewID & "']//w:t", xnm).InnerText = txtAdd.Text
 
                 xnNew = xdd.ImportNode(xnCmntTemplate, True)    ' inserts comment into the file
                 xnNode.PrependChild(xnNew)
@@ -158,30 +157,29 @@ Public Class Comment
     End Sub
 
     Private Sub Edit_Click()
-        Dim sText As String = txtAdd.Text
         Dim xdd As XmlDocument = getWordMLDoc()
         Dim xnm As XmlNamespaceManager = GetNameSpaceManager(xdd)
         Dim xddNew As XmlDocument
-        Dim xnNode, xnImportNode, xnCmntTemplate, xnCmmtContent As XmlNode
+        Dim xnNode, xnAnnotation, xnCmntTemplate, xnCmmtContent As XmlNode
 
 
         Try
             xnNode = xdd.DocumentElement.SelectSingleNode("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]/aml:content", xnm)
-            xnImportNode = xnNode.ParentNode
+            xnAnnotation = xnNode.ParentNode
 
             xddNew = New XmlDocument
             xddNew.Load(Server.MapPath("WordCommentFragment.xml"))
 
             xnCmntTemplate = xddNew.DocumentElement.SelectSingleNode("//aml:annotation/aml:content", xnm)
 
-            xnImportNode.RemoveChild(xnImportNode("aml:content"))
+            xnAnnotation.RemoveChild(xnAnnotation("aml:content"))
 
             xnCmmtContent = xdd.ImportNode(xnCmntTemplate, True)
-            xnImportNode.AppendChild(xnCmmtContent)
+            xnAnnotation.AppendChild(xnCmmtContent)
 
-            xnImportNode.SelectSingleNode("@aml:createdate", xnm).Value = Now.ToString("s")
+            xnAnnotation.SelectSingleNode("@aml:createdate", xnm).Value = Now.ToString("s")
 
-            xnImportNode.SelectSingleNode("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]//w:t", xnm).InnerText = txtAdd.Text
+            xnAnnotation.SelectSingleNode("//aml:annotation[@aml:id=" & XPathLiteral(nID) & "]//w:t", xnm).InnerText = txtAdd.Text
 
             saveWordMLDoc(xdd)
 
@@ -297,12 +295,12 @@ Public Class Comment
     End Function
     Private Function GetNameSpaceManager(ByVal xdd As XmlDocument) As XmlNamespaceManager
 
-        Dim xnm As Object
+        Dim xnm As XmlNamespaceManager
 
         xnm = New XmlNamespaceManager(xdd.NameTable)
         For Each oAttrib As XmlAttribute In xdd.DocumentElement.Attributes
             If oAttrib.Prefix = "xmlns" Then
-                xnm.AddNamespace(oAttrib.LocalName.ToString, oAttrib.Value.ToString)
+                xnm.AddNamespace(oAttrib.LocalName, oAttrib.Value)
             End If
         Next
 
