@@ -55,15 +55,11 @@ Public Class OpenDoc
     <WebMethod()> _
     Public Function Listing(ByVal Scenario As String) As XmlDocument
 
-        Dim strFolder As String
-
-        strFolder = Scenario
-
         Dim DirInfoRoot As DirectoryInfo
         Dim DirProject As DirectoryInfo
 
         ' Scenario becomes a folder name; a value such as ..\other is rejected by ResolveInBase.
-        DirInfoRoot = New DirectoryInfo(ResolveInBase(System.AppDomain.CurrentDomain.BaseDirectory + strFolder + "/"))
+        DirInfoRoot = New DirectoryInfo(ResolveInBase(System.AppDomain.CurrentDomain.BaseDirectory + Scenario + "/"))
 
         Dim xdRet As XmlDocument
         xdRet = New XmlDocument
@@ -175,7 +171,7 @@ Public Class OpenDoc
     ''' </summary>
     Private Function GetNameSpaceManager(ByVal xdd As XmlDocument) As XmlNamespaceManager
 
-        Dim xnmsRet As Object
+        Dim xnmsRet As XmlNamespaceManager
         Dim xattr As XmlAttribute
 
         xnmsRet = New XmlNamespaceManager(xdd.NameTable)
@@ -183,8 +179,8 @@ Public Class OpenDoc
         For Each xattr In xdd.DocumentElement.Attributes
 
             If xattr.Prefix = "xmlns" Then
-                xnmsRet.AddNamespace(xattr.LocalName.ToString, _
-                 xattr.Value.ToString)
+                xnmsRet.AddNamespace(xattr.LocalName, _
+                 xattr.Value)
             End If
 
         Next
