@@ -68,9 +68,9 @@ Public Class Detail
     'Poplate the table of available transforms
     Public Sub ProcessDocument()
         Dim nCount, nCols As Integer
-        Dim ctlLit As Object
+        Dim ctlLit As LiteralControl
         Dim chkEx As CheckBox
-        Dim ctlLitEnd As Object
+        Dim ctlLitEnd As LiteralControl
         Dim sApp As String
         Dim sXSLTFile As String
         Dim dtsXSL As DataSet
@@ -196,7 +196,7 @@ Public Class Detail
         Dim xnmNs As New XmlNamespaceManager(xdd.NameTable)
         For Each xattNS In xdd.DocumentElement.Attributes
             If xattNS.Prefix = "xmlns" Then
-                xnmNs.AddNamespace(xattNS.LocalName.ToString, xattNS.Value.ToString)
+                xnmNs.AddNamespace(xattNS.LocalName, xattNS.Value)
             End If
         Next
         'I am working around a XPath issue in Excel ***** 3 in this Beta of Office 2003 will correct this problem
