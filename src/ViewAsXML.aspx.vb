@@ -48,17 +48,17 @@ Public Class ViewAsXML
                 Response.Write(xmlDoc.InnerXml)
             Else
                 ' Instantiate XslTransform component
-                Dim xslDoc As New System.Xml.Xsl.XslTransform
+                Dim xslt As New System.Xml.Xsl.XslTransform
 
                 ' Load XSLT logic  
                 If InStr(sXSLFile, ":\") > 0 Then
-                    xslDoc.Load(Comment.GetPathInApplication(sXSLFile))
+                    xslt.Load(Comment.GetPathInApplication(sXSLFile))
                 Else
-                    xslDoc.Load(Comment.GetPathInApplication(Server.MapPath(sXSLFile)))
+                    xslt.Load(Comment.GetPathInApplication(Server.MapPath(sXSLFile)))
                 End If
 
                 Dim output As New System.IO.StringWriter
-                xslDoc.Transform(xmlDoc, Nothing, output)
+                xslt.Transform(xmlDoc, Nothing, output)
                 Response.Write(output.ToString)
             End If
 
