@@ -43,11 +43,11 @@ Public Class ProjectTaskAdd
     End Sub
 
     Private Sub WriteDataSet(ByVal sFile As String)
-        Dim fs1 As New FileStream(sFile, FileMode.Create)
-        Dim m_xmlr As XmlTextWriter = New XmlTextWriter(fs1, Encoding.Unicode)
+        Dim fs As New FileStream(sFile, FileMode.Create)
+        Dim tw As New XmlTextWriter(fs, Encoding.Unicode)
 
-        dsProject.WriteXml(m_xmlr)
-        m_xmlr.Close()
+        dsProject.WriteXml(tw)
+        tw.Close()
 
         dsProject.Clear()
     End Sub
@@ -66,11 +66,11 @@ Public Class ProjectTaskAdd
         sScenarioFolder = AppDomain.CurrentDomain.BaseDirectory _
                           & Session("Scenario") & "/"
 
-        Dim sProjectFile
+        Dim sProjectFile As String
         sProjectFile = sScenarioFolder _
                        & qsFolder & "/Project.xml"
 
-        If Not IsInsideFolder(sScenarioFolder, CStr(sProjectFile)) Then
+        If Not IsInsideFolder(sScenarioFolder, sProjectFile) Then
             Throw New ArgumentException("Invalid folder.", "Folder")
         End If
 
