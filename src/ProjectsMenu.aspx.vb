@@ -54,20 +54,20 @@ Public Class ProjectsMenu
     Private Sub ProcessProjects()
         Dim sScenario As String
         sScenario = Session("Scenario")
-        Dim srpath As System.IO.DirectoryInfo
-        srpath = New System.IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory _
+        Dim diScenario As System.IO.DirectoryInfo
+        diScenario = New System.IO.DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory _
                                               & sScenario & "/")
 
         Dim OneFolder As System.IO.DirectoryInfo
-        Dim sProjectFile As System.IO.FileInfo
+        Dim fiProjectFile As System.IO.FileInfo
         Dim sFolder As String
 
-        For Each OneFolder In srpath.GetDirectories
+        For Each OneFolder In diScenario.GetDirectories
 
             sFolder = OneFolder.Name
-            sProjectFile = New System.IO.FileInfo(OneFolder.FullName & "\Project.xml")
+            fiProjectFile = New System.IO.FileInfo(OneFolder.FullName & "\Project.xml")
 
-            If sProjectFile.Exists Then
+            If fiProjectFile.Exists Then
                 Dim sProjectName, sProjectScenario As String
 
                 dsProject.ReadXml(OneFolder.FullName & "\Project.xml")
