@@ -27,16 +27,16 @@ Public Class Documents
 
     'This function is for loading documents from the session variable dstInput into the screen
     Private Sub GetData()
-        Dim sXMLFile As String
+        Dim sName As String
         Dim sDesc As String
-        Dim dtbBind As New DataTable
+        Dim dtbBind As DataTable
         Dim drwCurrent As DataRow
         dtbBind = Session("dstInput").Tables("Documents")
         Try
             For Each drwCurrent In dtbBind.Rows
-                sXMLFile = drwCurrent("Name")
+                sName = drwCurrent("Name")
                 sDesc = drwCurrent("Description")
-                chkList.Items.Add("<Span onmouseover='RollOver(this,0,""" & sDesc & """,""CheckBoxHover"")' onmouseout='RollOver(this,1,"""", ""CheckBox"")'> " + sXMLFile + "</Span>")
+                chkList.Items.Add("<Span onmouseover='RollOver(this,0,""" & sDesc & """,""CheckBoxHover"")' onmouseout='RollOver(this,1,"""", ""CheckBox"")'> " + sName + "</Span>")
                 If drwCurrent("Selected") Then
                     chkList.Items(chkList.Items.Count - 1).Selected = True
                 End If
@@ -50,7 +50,7 @@ Public Class Documents
     Private Sub ReplaceData()
         Dim nIdx As Integer
         Dim drwCurrent As DataRow
-        Dim dtbDocs As New DataTable
+        Dim dtbDocs As DataTable
         Try
             dtbDocs = Session("dstInput").Tables("Documents")
             For Each drwCurrent In dtbDocs.Rows
@@ -66,8 +66,7 @@ Public Class Documents
     'that will then run all the documents for a perfomance test
     Private Sub ReturnSelected()
         Dim drwCurrent As DataRow
-        Dim dtbDocs As New DataTable
-        Dim nCnt As Integer
+        Dim dtbDocs As DataTable
         Try
             dtbDocs = Session("dstInput").Tables("Documents")
             For Each drwCurrent In dtbDocs.Rows
