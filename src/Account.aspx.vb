@@ -132,7 +132,6 @@ Public Class Account
         txtCustomer.Visible = True
         ddnCustomers.Visible = False
         cmdFilterCompany.Visible = False
-        cmdFilterCompany.Visible = False
         cmdFilterAccountOff.Visible = False
         txtFilterAccount.Visible = False
         txtFilterCompany.Visible = False
@@ -157,7 +156,6 @@ Public Class Account
         cmdFilterCompanyOff.Visible = False
         txtFilterAccount.Visible = False
         txtFilterCompany.Visible = False
-        cmdFilterAccountOff.Visible = False
         lblSearchText1.Visible = False
         lblSearchText2.Visible = False
         cmdFilterCompany.Visible = True
@@ -200,7 +198,7 @@ Public Class Account
     ''' The script is emitted only when the browser reports JavaScript support. sFormName must match
     ''' the form's id, and the key "InitialFocus" registers it once per page.
     ''' </summary>
-    Function SetInitialFocus(ByVal ctl As System.Web.UI.Control, ByVal sFormName As String)
+    Sub SetInitialFocus(ByVal ctl As System.Web.UI.Control, ByVal sFormName As String)
         If ctl.Page.Request.Browser.JavaScript Then
             Dim sb As StringBuilder = New StringBuilder
             sb.Append("<Script Language = 'JavaScript'>")
@@ -216,17 +214,17 @@ Public Class Account
             sb.Append("</SCRIPT>")
             ctl.Page.RegisterClientScriptBlock("InitialFocus", sb.ToString)
         End If
-    End Function
+    End Sub
     ''' <summary>
     ''' Writes text-box values as strings into row 0 of the session "Customer" table, which must
     ''' already have a row.
     ''' </summary>
     Private Sub ReplaceData()
-        Dim tbl As DataTable = New DataTable
+        Dim tbl As DataTable
         Dim col As DataColumn
         Dim txt As TextBox
         Try
-            tbl = CType(Session.item("dstInput").Tables("Customer"), DataTable)
+            tbl = Session.item("dstInput").Tables("Customer")
             Session.item("Customer") = txtCustomer.Text
             For Each col In tbl.Columns
                 txt = Me.FindControl("txt" & col.ColumnName)
@@ -238,11 +236,11 @@ Public Class Account
         End Try
     End Sub
     Private Sub ReturnSelected()
-        Dim tbl As DataTable = New DataTable
+        Dim tbl As DataTable
         Dim col As DataColumn
 
         Try
-            tbl = CType(Session.item("dstInput").Tables("Customer"), DataTable)
+            tbl = Session.item("dstInput").Tables("Customer")
             For Each col In tbl.Columns
                 Response.Write(tbl.Rows(0)(col.ColumnName))
             Next
