@@ -33,33 +33,27 @@ Public MustInherit Class SummaryProject
 
     Private Sub Page_Load(ByVal sender As System.Object, _
                 ByVal e As System.EventArgs) Handles MyBase.Load
-        Dim linkSummary As HyperLink = Me.Summary
-        Dim linkDocuments As HyperLink = Me.Documents
-        Dim linkNotes As HyperLink = Me.Notes
-        Dim linkTasks As HyperLink = Me.Tasks
-        Dim linkDelete As HyperLink = Me.Delete
-
-        With linkSummary
+        With Me.Summary
             .NavigateUrl = "Summary.aspx?Folder=" & sFolder & "&Summary=True"
             .ToolTip = "Show Cross-Document Summary Pane"
         End With
 
-        With linkDocuments
+        With Me.Documents
             .NavigateUrl = "Summary.aspx?Folder=" & sFolder & "&Docs=True"
             .ToolTip = "Show Documents Pane"
         End With
 
-        With linkNotes
+        With Me.Notes
             .NavigateUrl = "Summary.aspx?Folder=" & sFolder & "&Notes=True"
             .ToolTip = "Show Notes Pane"
         End With
 
-        With linkTasks
+        With Me.Tasks
             .NavigateUrl = "Summary.aspx?Folder=" & sFolder & "&Tasks=True"
             .ToolTip = "Show Tasks Pane"
         End With
 
-        With linkDelete
+        With Me.Delete
             .NavigateUrl = "Summary.aspx?Folder=" & sFolder & "&Delete=Remove"
         End With
     End Sub
