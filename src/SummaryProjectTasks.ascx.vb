@@ -43,8 +43,7 @@ Public MustInherit Class SummaryProjectTasks
     Public Sub chkCompleteClick(ByVal sender As Object, ByVal e As EventArgs)
 
         Dim chk As WebControls.CheckBox = CType(sender, WebControls.CheckBox)
-        Dim c As Control = chk.NamingContainer
-        Dim dgi As DataGridItem = CType(c, DataGridItem)
+        Dim dgi As DataGridItem = CType(chk.NamingContainer, DataGridItem)
         Dim nID As Integer = CInt(dgi.Cells(0).Text)
         Response.Redirect("Summary.aspx?Folder=" & Server.UrlEncode(sFolder) & "&ID=" & nID & "&Status=" & chk.Checked)
 
